@@ -1,0 +1,34 @@
+using System.Diagnostics;
+
+namespace Utilities
+{
+    public static class Shell_
+    {
+        public static int Shell(string command, string arguments = "", ProcessWindowStyle windowstyle = ProcessWindowStyle.Minimized, bool Wait = false, bool UseShellExecute = false, int Timeout = -1)
+        {
+            int function_return_value = default;
+            // Starts the process without capturing its output; the Process object is never
+            // disposed here.
+            var proc = System.Diagnostics.Process.Start(new ProcessStartInfo(command)
+            {
+                Arguments = arguments,
+                UseShellExecute = UseShellExecute,
+                RedirectStandardError = false,
+                WindowStyle = windowstyle,
+                CreateNoWindow = false
+            });
+
+            if (Wait)
+            {
+                // A timeout of -1 waits indefinitely; otherwise it waits up to Timeout
+                // milliseconds and returns even if the program is still running.
+                if (Timeout == -1)
+                    proc.WaitForExit();
+                else
+                    proc.WaitForExit(Timeout);
+            }
+            // Always returns 0, whether or not the program finished or failed.
+            return function_return_value;
+        }
+    }
+}
