@@ -924,7 +924,7 @@ Public Class mainform
     Try
       f_txt = My.Computer.FileSystem.GetTempFileName
       Report(f_txt)
-      Utilities.Shell_.Shell("notepad.exe """ & f_txt & """", "", ProcessWindowStyle.Minimized, False, False, -1)
+      Utilities.Shell_.Shell("notepad.exe", """" & f_txt & """", ProcessWindowStyle.Minimized, False, False, -1)
     Catch ex As Exception
       StopProgress()
       Utilities.Msgs_.ShowBox(ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)

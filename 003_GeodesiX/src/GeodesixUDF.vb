@@ -232,7 +232,7 @@ Public Class GeodesixUDF
             ' again. The divisor is 10,000 ticks per millisecond times 1000. A gap of 4,000,000
             ' ticks therefore gives 0.4 and counts as a duplicate. The clock is reset on every
             ' suppressed call, so identical calls less than a second apart keep being suppressed.
-            If AreEqual_.AreEqual(request, prequest) AndAlso
+            If AreEqual_.AreEqual(r, prequest) AndAlso
                     AreEqual_.AreEqual(a1, parg1) AndAlso
                     AreEqual_.AreEqual(a2, parg2) AndAlso
                     AreEqual_.AreEqual(a3, parg3) AndAlso

@@ -112,10 +112,10 @@ Partial Class UIImportXML
         '
         'dgvFormulas
         '
-        Me.dgvFormulas.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.dgvFormulas.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.AllCells
         Me.dgvFormulas.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dgvFormulas.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.colName, Me.colFormula, Me.colRename})
+        Me.dgvFormulas.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.dgvFormulas.Location = New System.Drawing.Point(50, 121)
         Me.dgvFormulas.Name = "dgvFormulas"
         Me.dgvFormulas.RowHeadersWidth = 20

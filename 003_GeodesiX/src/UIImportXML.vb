@@ -11,6 +11,7 @@ Public Class UIImportXML
         _Excel = excelapp
         Filename = My.MySettings.Default.ImportXMLFile
         cmbLevels.SelectedItem = My.MySettings.Default.XMLLevels
+        If cmbLevels.SelectedIndex < 0 Then cmbLevels.SelectedIndex = 0
         txtTag.Text = My.MySettings.Default.XMLTag
         LoadFormulas(My.MySettings.Default.Formulas)
     End Sub
@@ -52,7 +53,7 @@ Public Class UIImportXML
             If Int32.TryParse(cmbLevels.SelectedItem.ToString(), xmlLevels) = False Then
                 xmlLevels = Int32.MaxValue
             End If
-            My.MySettings.Default.JSONLevels = xmlLevels.ToString()
+            My.MySettings.Default.XMLLevels = xmlLevels.ToString()
             My.MySettings.Default.XMLTag = txtTag.Text
             step_ = "reading XML file"
             Dim filecontent As String = File.ReadAllText(Filename)
