@@ -2,6 +2,7 @@
 // add-in reaches them late-bound, with the loading of the add-in's modules, the calculation of
 // every formula cell and the RTD servers' topics.
 using System;
+using System.IO;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
@@ -51,7 +52,7 @@ namespace Excel
 
         public Workbooks Workbooks { get; }
 
-        public Workbook ActiveWorkbook { get; set; }
+        public Workbook ActiveWorkbook { get; internal set; }
 
         public Sheets Worksheets => ActiveWorkbook?.Worksheets;
 
@@ -71,6 +72,14 @@ namespace Excel
 
         public void LoadAddin(string path)
         {
+            // The add-in's own references are looked up in its folder, as Excel does for a
+            // registered add-in.
+            var folder = Path.GetDirectoryName(Path.GetFullPath(path));
+            AppDomain.CurrentDomain.AssemblyResolve += (s, e) =>
+            {
+                var file = Path.Combine(folder, new AssemblyName(e.Name).Name + ".dll");
+                return File.Exists(file) ? Assembly.LoadFrom(file) : null;
+            };
             LoadAddin(Assembly.LoadFrom(path));
         }
 
@@ -287,9 +296,7 @@ namespace Excel
         /// <summary>
         /// By number from 1 or by name.
         /// </summary>
-        public Workbook this[object index] =>
-            (index is string name ? list.FirstOrDefault(w => string.Equals(w.Name, name, StringComparison.OrdinalIgnoreCase))
-                : list.ElementAtOrDefault(Convert.ToInt32(index) - 1)) ?? throw new COMException("Invalid index.", unchecked((int)0x8002000B));
+        public Workbook this[object index] => Sheets.Find(list, index, w => w.Name);
 
         /// <summary>
         /// A new active workbook "BookN" with one empty "Sheet1".
@@ -323,6 +330,6 @@ namespace Excel
 
         public Sheets Worksheets { get; }
 
-        public Worksheet ActiveSheet { get; set; }
+        public Worksheet ActiveSheet { get; internal set; }
     }
 }

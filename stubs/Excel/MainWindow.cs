@@ -43,7 +43,6 @@ namespace Excel
             var window = new MainWindow(application);
             if (addin != null)
                 application.LoadAddin(addin);
-            application.Calculate();
             System.Windows.Forms.Application.Run(window);
         }
     }
@@ -102,6 +101,8 @@ namespace Excel
                     foreach (var item in manager.Items.Where(x => x.TaskPaneInstance != null))
                         Host(item);
             }
+            // The sheet is first calculated once the add-in's panes are in place.
+            application.Calculate();
             ShowSheet();
         }
 

@@ -21,6 +21,7 @@ namespace Notepad
             };
             var form = new Form { Text = (path == "" ? "Untitled" : Path.GetFileName(path)) + " - Notepad", Size = new Size(800, 600) };
             form.Controls.Add(text);
+            form.Shown += (s, e) => text.Select(0, 0);
             Application.Run(form);
         }
     }
