@@ -8,9 +8,10 @@ Public Class Formula
     Public ReadOnly Property Name As String
     Public ReadOnly Property Formula As String
     Public ReadOnly Property Rename As String
-    Public Sub New(n As String, f As String, r As String)
-        Me.Name = n
-        Me.Formula = f
-        Me.Rename = r
+    ' Json.NET fills the parameters from the saved properties of the same names.
+    Public Sub New(name As String, formula As String, rename As String)
+        Me.Name = name
+        Me.Formula = formula
+        Me.Rename = rename
     End Sub
 End Class

@@ -68,6 +68,8 @@ Public Class GoogleMap
             Me.Browser.CoreWebView2.AddWebResourceRequestedFilter("*", CoreWebView2WebResourceContext.Image)
 
             Me.Controls.Add(Me.Browser)
+            ' Docked last (front), it fills what the address and status bars leave.
+            Me.Browser.BringToFront()
             Me.Browser.Dock = DockStyle.Fill
             Me.Browser.Visible = True
         End If
@@ -138,6 +140,7 @@ Public Class GoogleMap
             StatusBar.Visible = False
         Else
             StatusText.Text = [Enum].GetName(GetType(CoreWebView2WebErrorStatus), e.WebErrorStatus)
+            StatusText.Visible = True
         End If
         Me.Cursor = Cursors.Default
         Me.Parent.Cursor = Cursors.Default
@@ -311,7 +314,8 @@ Public Class GoogleMap
         Try
             Dim u = New Uri(url)
         Catch ex As Exception
-            StatusBar.Text = ex.Message
+            StatusText.Text = ex.Message
+            StatusText.Visible = True
             StatusBar.Visible = True
             Return
         End Try
@@ -366,8 +370,8 @@ Public Class GoogleMap
         ' Converts parameters to a JavaScript argument list
         Dim _args As New StringBuilder
         ' Booleans become true or false. A string starting with "[" is passed raw as an array
-        ' literal. Other strings are quoted, with backslash and apostrophe escaped. Everything
-        ' else goes in through ToString. Example: RunScript("f", "a'b", True, 3, "[1,2]") gives
+        ' literal. Other strings are quoted, with backslash, apostrophe and line breaks escaped.
+        ' Everything else goes in through ToString. Example: RunScript("f", "a'b", True, 3, "[1,2]") gives
         ' f('a\'b',true,3,[1,2]).
         For i As Integer = 0 To args.Count - 1
             Select Case True
@@ -379,7 +383,7 @@ Public Class GoogleMap
                     End If
                 Case TypeOf args(i) Is String AndAlso Not args(i).ToString().StartsWith("[")
                     _args.Append("'")
-                    _args.Append(args(i).ToString().Replace("\", "\\").Replace("'", "\'"))
+                    _args.Append(args(i).ToString().Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n"))
                     _args.Append("'")
                 Case Else
                     _args.Append(args(i))

@@ -15,6 +15,8 @@ Partial Friend Class Map
 
     Public Sub New()
         InitializeComponent()
+        ' Mono lays a tool strip text box out at its box's preferred width, which is 0 there.
+        txtFind.Control.MinimumSize = txtFind.Size
         ' CType throws if the current add-in module is not a GeodesiXEXL.
         _GeodesiXEXL = CType(AddinExpress.MSO.ADXAddinModule.CurrentInstance, GeodesiXEXL)
     End Sub

@@ -46,7 +46,7 @@ Public Class GeodesicsTests
     <Fact>
     Public Sub GeocodeAndDirectionsAgainstMapsService()
         Dim port = FreePort()
-        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MapsService.exe")
+        Dim exe = Path.Combine(Path.GetDirectoryName(GetType(GeodesicsTests).Assembly.Location), "MapsService.exe")
         Dim service = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & port) With {
             .UseShellExecute = False, .RedirectStandardOutput = True})
         Try

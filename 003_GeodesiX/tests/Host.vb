@@ -81,11 +81,14 @@ Public Module Host
         listener.Start()
         Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
         listener.Stop()
-        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MapsService.exe")
+        Dim exe = Path.Combine(Path.GetDirectoryName(GetType(Host).Assembly.Location), "MapsService.exe")
         Service = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & port) With {
             .UseShellExecute = False, .RedirectStandardOutput = True})
         Service.StandardOutput.ReadLine()
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Service.Kill()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub()
+                                                             Service.Kill()
+                                                             If Loaded.IsValueCreated Then OnUI(Sub() AddIn.MapTaskPane.TaskPaneInstance.Dispose())
+                                                         End Sub
         Using key = Registry.CurrentUser.CreateSubKey("Software\GeodesiX")
             key.SetValue("ServiceURL", "http://127.0.0.1:" & port & "/")
             key.SetValue("Key", "test-key")
