@@ -61,7 +61,7 @@ Public Class mainform
         AddError("This is fatal and unresolvable. Only possible solution: Re-install Windows. Sorry.")
       Else
         For Each temp In key.GetSubKeyNames
-          If temp = GEODESIX_NAME Then
+          If String.Equals(temp, GEODESIX_NAME, StringComparison.OrdinalIgnoreCase) Then
             found = True
             ' The subkey is reopened writable so StubPath can be rewritten. Without write access
             ' this throws, which HandleError reports.
@@ -202,7 +202,7 @@ Public Class mainform
     If rtb.Text = "" Then
       rtb.Text = msg
     Else
-      rtb.Text = rtb.Text & vbLf & msg
+      rtb.Text = rtb.Text & vbCr & msg
     End If
     rtb.Invalidate()
     ' DoEvents repaints the form during the long synchronous run. It also lets menu clicks, timer

@@ -96,7 +96,7 @@ Public Class MainformTests
                  Thread.Sleep(20)
                End While
                For Each pass In {1, 2}
-                 Assert.Single(Text.RegularExpressions.Regex.Matches(form.txtMessages.Text, "\d+ error\(s\)\r\d+ warning\(s\)\r\d+ fixe\(s\)"))
+                 Assert.Single(Text.RegularExpressions.Regex.Matches(form.txtMessages.Text, "\d+ error\(s\)\s\d+ warning\(s\)\s\d+ fixe\(s\)"))
                  Assert.Same(form.tbpSummary, form.tbcMain.SelectedTab)
                  Assert.Equal({"MS Office not installed"}, Boxes)
                  For Each box In {form.txtWinVersion, form.txtHost, form.txtGeocoderStatus, form.txtAddinStatus, form.txtActiveInstallStatus, form.txtExcelStatus, form.rtbNLog}
@@ -215,9 +215,18 @@ Public Class MainformTests
                Registry.CurrentUser.CreateSubKey(components).Close()
                form.ClearAll()
                form.ActiveInstall(form.tbpActiveInstall)
-               ' Mono lists subkey names in lower case, so the job never matches an entry named
-               ' GeodesiX here, and its StubPath fix can't be reached on Mono.
                Assert.Contains("Active Install entry for GeodesiX not found", form.txtActiveInstallStatus.Text)
+
+               Using entry = Registry.CurrentUser.CreateSubKey(components & "\GeodesiX")
+                 entry.SetValue("StubPath", "old")
+               End Using
+               form.ClearAll()
+               form.ActiveInstall(form.tbpActiveInstall)
+               Dim expected = """" & Utilities.GetExecutingPath_.GetExecutingPath() & "\UDFInstaller"" install GeodesiX"
+               Assert.Contains("Changed to " & expected, form.txtMessages.Text)
+               Using entry = Registry.CurrentUser.OpenSubKey(components & "\GeodesiX")
+                 Assert.Equal(expected, entry.GetValue("StubPath"))
+               End Using
              End Sub)
   End Sub
 
