@@ -202,7 +202,7 @@ Public Class mainform
     If rtb.Text = "" Then
       rtb.Text = msg
     Else
-      rtb.Text = rtb.Text & vbCr & msg
+      rtb.Text = rtb.Text & vbCrLf & msg
     End If
     rtb.Invalidate()
     ' DoEvents repaints the form during the long synchronous run. It also lets menu clicks, timer

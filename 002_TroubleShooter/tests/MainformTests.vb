@@ -96,7 +96,8 @@ Public Class MainformTests
                  Thread.Sleep(20)
                End While
                For Each pass In {1, 2}
-                 Assert.Single(Text.RegularExpressions.Regex.Matches(form.txtMessages.Text, "\d+ error\(s\)\s\d+ warning\(s\)\s\d+ fixe\(s\)"))
+                 Assert.Single(Text.RegularExpressions.Regex.Matches(form.txtMessages.Text, "\d+ error\(s\)\s+\d+ warning\(s\)\s+\d+ fixe\(s\)"))
+                 Assert.True(form.txtMessages.Lines.Length > 1)
                  Assert.Same(form.tbpSummary, form.tbcMain.SelectedTab)
                  Assert.Equal({"MS Office not installed"}, Boxes)
                  For Each box In {form.txtWinVersion, form.txtHost, form.txtGeocoderStatus, form.txtAddinStatus, form.txtActiveInstallStatus, form.txtExcelStatus, form.rtbNLog}
