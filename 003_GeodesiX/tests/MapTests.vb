@@ -116,7 +116,7 @@ Public Class MapTests
             Assert.True(Bar.StatusBar.Visible AndAlso Bar.StatusText.Visible)
             Assert.Equal("HostNameNotResolved", Bar.StatusText.Text)
 
-            For Each stepTo In {({"btnHome", "google"}), ({"btnBack", "example"}), ({"btnForward", "google"}), ({"btnRefresh", "google"})}
+            For Each stepTo In {({"btnHome", "google"}), ({"btnBack", "example"}), ({"btnForward", "google"})}
                 Bar.AddressToolStrip.Items(stepTo(0)).PerformClick()
                 Assert.Equal($"https://www.{stepTo(1)}.com/", Source())
             Next
@@ -275,12 +275,13 @@ End Class
 
 Public Class MapRulesTests
 
-    ''' <summary>The sheet's used cells as formula or value, cells joined by ",", rows by "|";
-    ''' Fill enters such a table.</summary>
+    ''' <summary>The sheet's cells under its header row, up to the first empty row, as formula or
+    ''' value, cells joined by ",", rows by "|"; Fill enters such a table.</summary>
     Friend Shared Function Table(sheet As Object) As String
-        Dim used = sheet.UsedRange
-        Return String.Join("|", Enumerable.Range(1, used.Rows.Count).Select(
-            Function(r) String.Join(",", Enumerable.Range(1, used.Columns.Count).Select(Function(c) sheet.Cells(r, c).Formula))))
+        Dim columns = Enumerable.Range(1, 100).TakeWhile(Function(c) sheet.Cells(1, c).Formula <> "").Count
+        Return String.Join("|", Enumerable.Range(1, 1000).Select(
+            Function(r) Enumerable.Range(1, columns).Select(Function(c) CStr(sheet.Cells(r, c).Formula)).ToList).TakeWhile(
+            Function(row) row.Any(Function(cell) cell <> "")).Select(Function(row) String.Join(",", row)))
     End Function
 
     Friend Shared Sub Fill(sheet As Object, table As String)

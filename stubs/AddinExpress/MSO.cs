@@ -22,16 +22,10 @@ namespace AddinExpress.MSO
         public object HostApplication { get; set; }
 
         public event EventHandler AddinStartupComplete;
-        public event EventHandler AddinBeginShutdown;
 
         public void RaiseAddinStartupComplete()
         {
             AddinStartupComplete?.Invoke(this, EventArgs.Empty);
-        }
-
-        public void RaiseAddinBeginShutdown()
-        {
-            AddinBeginShutdown?.Invoke(this, EventArgs.Empty);
         }
     }
 

@@ -18,11 +18,6 @@ namespace Excel
 {
     public class Application : IRTDUpdateEvent
     {
-        /// <summary>
-        /// The Application created last.
-        /// </summary>
-        public static Application Current { get; private set; }
-
         internal readonly List<ADXAddinModule> Modules = new List<ADXAddinModule>();
         readonly List<ADXExcelAddinModule> functionModules = new List<ADXExcelAddinModule>();
         readonly List<Assembly> addins = new List<Assembly>();
@@ -45,7 +40,6 @@ namespace Excel
 
         public Application()
         {
-            Current = this;
             Workbooks = new Workbooks(this);
             WorksheetFunction = new WorksheetFunction(this);
         }

@@ -106,13 +106,6 @@ namespace Excel
             ShowSheet();
         }
 
-        protected override void OnFormClosing(FormClosingEventArgs e)
-        {
-            foreach (var module in application.Modules)
-                module.RaiseAddinBeginShutdown();
-            base.OnFormClosing(e);
-        }
-
         /// <summary>
         /// Docks the pane at its position beside the grid, in a panel with a close button, shown
         /// and hidden with the pane.

@@ -86,21 +86,6 @@ namespace Excel
 
         public Cells Cells { get; }
 
-        /// <summary>
-        /// The rectangle from the first to the last non-empty row and column (A1 on an empty
-        /// sheet).
-        /// </summary>
-        public UsedRange UsedRange
-        {
-            get
-            {
-                var used = Ranges.Values.Where(r => r.HasFormula || r.Value != null).ToList();
-                if (used.Count == 0)
-                    return new UsedRange(1, 1);
-                return new UsedRange(used.Max(r => r.Row) - used.Min(r => r.Row) + 1, used.Max(r => r.Column) - used.Min(r => r.Column) + 1);
-            }
-        }
-
         internal static long Key(int row, int column) => (long)row << 20 | (uint)column;
 
         internal Range Peek(int row, int column) => Ranges.TryGetValue(Key(row, column), out Range r) ? r : null;
@@ -154,29 +139,6 @@ namespace Excel
             foreach (var range in worksheet.Ranges.Values)
                 range.Enter("");
         }
-    }
-
-    public class UsedRange
-    {
-        internal UsedRange(int rows, int columns)
-        {
-            Rows = new Extent(rows);
-            Columns = new Extent(columns);
-        }
-
-        public Extent Rows { get; }
-
-        public Extent Columns { get; }
-    }
-
-    public class Extent
-    {
-        internal Extent(int count)
-        {
-            Count = count;
-        }
-
-        public int Count { get; }
     }
 
     public class Range

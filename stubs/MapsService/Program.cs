@@ -1,6 +1,6 @@
 // Stands in for Google's Geocoding and Directions JSON web services (geocode/json and
 // directions/json), which Geodesics calls. It answers on http://127.0.0.1:<port>/ from the table
-// of places in places.csv beside it, with only the fields that Geodesics reads.
+// of places in places.csv beside it, with the fields that Geodesics reads.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -16,7 +16,7 @@ namespace MapsService
 {
     class Place
     {
-        public string Name, Address, Country, Locality;
+        public string Name, Address, Country, Locality, PlaceId, LocationType;
         public double Lat, Lng;
     }
 
@@ -35,7 +35,7 @@ namespace MapsService
             places = File.ReadLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "places.csv")).Skip(1)
                 .Where(l => l.Trim() != "")
                 .Select(l => Regex.Split(l, ",(?=(?:[^\"]*\"[^\"]*\")*[^\"]*$)").Select(f => f.Trim('"')).ToArray())
-                .Select(f => new Place { Name = f[0], Address = f[1], Lat = double.Parse(f[2], Inv), Lng = double.Parse(f[3], Inv), Country = f[4], Locality = f[5] })
+                .Select(f => new Place { Name = f[0], Address = f[1], Lat = double.Parse(f[2], Inv), Lng = double.Parse(f[3], Inv), Country = f[4], Locality = f[5], PlaceId = f[6], LocationType = f[7] })
                 .ToList();
             var prefix = "http://127.0.0.1:" + args[0] + "/";
             var listener = new HttpListener();
@@ -91,7 +91,8 @@ namespace MapsService
                     new JObject { { "long_name", p.Locality }, { "types", new JArray("locality", "political") } },
                     new JObject { { "long_name", p.Country }, { "types", new JArray("country", "political") } }) },
                 { "formatted_address", p.Address },
-                { "geometry", new JObject { { "location", new JObject { { "lat", p.Lat }, { "lng", p.Lng } } } } }
+                { "geometry", new JObject { { "location", new JObject { { "lat", p.Lat }, { "lng", p.Lng } } }, { "location_type", p.LocationType } } },
+                { "place_id", p.PlaceId }
             };
             return new JObject { { "results", new JArray(result) }, { "status", "OK" } };
         }

@@ -71,8 +71,8 @@ namespace Google.OpenLocationCode
         }
 
         // True for a full or short code: one '+' at an even position from 2 to 8, symbols only
-        // (any case), '0' padding in pairs directly before the '+' with nothing after it, and never
-        // a single symbol after the '+'.
+        // (any case), '0' padding in pairs directly before the '+' of a full code with nothing after
+        // it, and never a single symbol after the '+'.
         public static bool IsValid(string code)
         {
             if (code == null) return false;
@@ -83,7 +83,7 @@ namespace Google.OpenLocationCode
             int pad = code.IndexOf('0');
             if (pad < 0)
                 pad = sep;
-            else if (pad == 0 || code.Length > sep + 1 || (sep - pad) % 2 == 1 || code.Substring(pad, sep - pad).Trim('0') != "")
+            else if (pad == 0 || sep < 8 || code.Length > sep + 1 || (sep - pad) % 2 == 1 || code.Substring(pad, sep - pad).Trim('0') != "")
                 return false;
             for (int i = 0; i < code.Length; i++)
                 if ((i < pad || i > sep) && Alphabet.IndexOf(code[i]) < 0)
