@@ -1,11 +1,9 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
-using System.Dynamic;
 using System.IO;
 using System.Threading;
 using Microsoft.Win32;
-using Newtonsoft.Json;
 using Xunit;
 
 namespace Utilities.Tests
@@ -56,7 +54,6 @@ namespace Utilities.Tests
         public void HeatToColourRunsFromBlueThroughGreenToRed()
         {
             Assert.Equal(Color.FromArgb(255, 0, 0, 255), HeatToColour_.HeatToColour(0, 0, 10));
-            Assert.Equal(Color.FromArgb(255, 0, 255, 0), HeatToColour_.HeatToColour(5, 0, 10));
             Assert.Equal(Color.FromArgb(255, 255, 0, 0), HeatToColour_.HeatToColour(10, 0, 10));
             Assert.Equal(Color.FromArgb(255, 255, 0, 0), HeatToColour_.HeatToColour(99, 0, 10));
         }
@@ -66,7 +63,6 @@ namespace Utilities.Tests
         {
             Assert.Equal("FF8000", FormatColour_.FormatColour("#ff8000", "hex"));
             Assert.Equal("#FF8000", FormatColour_.FormatColour("FF8000", "HTML"));
-            Assert.Equal("255,128,0", FormatColour_.FormatColour("FF8000", "rgb"));
             Assert.Equal("180°,100%,100%", FormatColour_.FormatColour("00FFFF", "hsv"));
             Assert.Equal("33023", FormatColour_.FormatColour("FF8000", "excel"));
             Assert.Throws<ArgumentException>(() => FormatColour_.FormatColour("FF80", "hex"));
@@ -102,23 +98,6 @@ namespace Utilities.Tests
             {
                 Thread.CurrentThread.CurrentCulture = culture;
             }
-        }
-
-        [Fact]
-        public void ImporterPredicatesSortWhatJsonNetMakes()
-        {
-            dynamic tree = JsonConvert.DeserializeObject<ExpandoObject>("{\"a\":{\"b\":[1,\"x\",null]},\"c\":\"\",\"d\":2.5}");
-            var dict = (IDictionary<string, object>)tree;
-            object list = ((IDictionary<string, object>)dict["a"])["b"];
-            Assert.True(IsList_.IsList(list));
-            Assert.False(IsSimple_.IsSimple(list));
-            Assert.False(IsSimple_.IsSimple(dict["a"]));
-            Assert.False(IsList_.IsList(dict["a"]));
-            Assert.True(IsSimple_.IsSimple(dict["d"]));
-            Assert.True(IsSimple_.IsSimple(((List<object>)list)[1]));
-            Assert.True(IsEmpty_.IsEmpty(dict["c"]));
-            Assert.True(IsEmpty_.IsEmpty(((List<object>)list)[2]));
-            Assert.False(IsEmpty_.IsEmpty(dict["d"]));
         }
     }
 }

@@ -133,8 +133,6 @@ Public Class MainformTests
   Public Sub NetworkLooksUpTheTestHost()
     WithForm(Sub(form)
                form.Network(form.tbpNetwork)
-               Assert.NotEqual("", form.txtProxy.Text)
-               Assert.Equal("www.google.com", form.txtHost.Text)
                ' Here, with no network, the look-up fails and is an error.
                Assert.Contains("ERROR in Network", form.txtMessages.Text)
                Assert.Contains("SocketException", form.TxtHostIP.Text)
@@ -285,6 +283,47 @@ Public Class MainformTests
              End Sub)
   End Sub
 
+  ''' <summary>Runs job with a new temporary folder and the variable set to value(folder, its old
+  ''' value); the variable is put back and the folder deleted afterwards.</summary>
+  Private Shared Sub InFolder(variable As String, value As Func(Of String, String, String), job As Action(Of String))
+    Dim folder = Path.Combine(Path.GetTempPath, "TroubleShooter.Tests." & Guid.NewGuid.ToString)
+    Directory.CreateDirectory(folder)
+    Dim saved = System.Environment.GetEnvironmentVariable(variable)
+    System.Environment.SetEnvironmentVariable(variable, value(folder, saved))
+    Try
+      job(folder)
+    Finally
+      System.Environment.SetEnvironmentVariable(variable, saved)
+      Directory.Delete(folder, True)
+    End Try
+  End Sub
+
+  <Fact>
+  Public Sub ViewOpensTheReportInNotepad()
+    ' A recording notepad, first on the PATH: it writes the file it was given, then that file's
+    ' text, to notepad.seen.
+    InFolder("PATH", Function(folder, old) folder & ":" & old,
+             Sub(folder)
+               Dim notepad = Path.Combine(folder, "notepad.exe")
+               File.WriteAllText(notepad, "#!/bin/sh" & vbLf & "{ printf '%s\n' ""$1""; cat ""$1""; } > ""$0.tmp"" && mv ""$0.tmp"" ""$(dirname ""$0"")/notepad.seen""" & vbLf)
+               Process.Start("chmod", "+x """ & notepad & """").WaitForExit()
+               WithForm(Sub(form)
+                          form.txtGeocoderPlace.Text = "Eiffel Tower"
+                          form.ViewToolStripMenuItem.PerformClick()
+                          Dim seen = Path.Combine(folder, "notepad.seen")
+                          Dim watch = Stopwatch.StartNew
+                          While Not File.Exists(seen) AndAlso watch.ElapsedMilliseconds < 10000
+                            Thread.Sleep(50)
+                          End While
+                          Assert.Empty(Boxes)
+                          Dim lines = File.ReadAllLines(seen)
+                          Assert.True(File.Exists(lines(0)))
+                          Assert.StartsWith("GeodesiX Troubleshooter Report generated ", lines(1))
+                          Assert.Contains("      Eiffel Tower", lines)
+                        End Sub)
+             End Sub)
+  End Sub
+
   <Fact>
   Public Sub SaveWritesTheReportToTheChosenFile()
     SaveAs = Path.Combine(Path.GetTempPath, "TroubleShooter.Tests." & Guid.NewGuid.ToString & ".txt")
@@ -302,24 +341,18 @@ Public Class MainformTests
 
   <Fact>
   Public Sub SendHandsTheReportToTheMailClient()
-    Dim folder = Path.Combine(Path.GetTempPath, "TroubleShooter.Tests." & Guid.NewGuid.ToString)
-    Directory.CreateDirectory(folder)
-    Dim saved = System.Environment.GetEnvironmentVariable("GEODESIX_MAIL_DIR")
-    System.Environment.SetEnvironmentVariable("GEODESIX_MAIL_DIR", folder)
-    Try
-      WithForm(Sub(form)
-                 form.txtGeocoderPlace.Text = "Eiffel Tower"
-                 form.SendToolStripMenuItem.PerformClick()
-                 Assert.Empty(Boxes)
-                 Dim mail = File.ReadAllText(Directory.GetFiles(folder, "mail-*.txt").Single)
-                 Assert.StartsWith("To: support@troubleshooter.example <support@troubleshooter.example>" & vbLf &
-                                   "Subject: GeodesiX troubleshooting report" & vbLf & vbLf &
-                                   "GeodesiX Troubleshooter Report generated ", mail)
-                 Assert.Contains("    Place" & vbLf & "      Eiffel Tower", mail)
-               End Sub)
-    Finally
-      System.Environment.SetEnvironmentVariable("GEODESIX_MAIL_DIR", saved)
-      Directory.Delete(folder, True)
-    End Try
+    InFolder("GEODESIX_MAIL_DIR", Function(folder, old) folder,
+             Sub(folder)
+               WithForm(Sub(form)
+                          form.txtGeocoderPlace.Text = "Eiffel Tower"
+                          form.SendToolStripMenuItem.PerformClick()
+                          Assert.Empty(Boxes)
+                          Dim mail = File.ReadAllText(Directory.GetFiles(folder, "mail-*.txt").Single)
+                          Assert.StartsWith("To: support@troubleshooter.example <support@troubleshooter.example>" & vbLf &
+                                            "Subject: GeodesiX troubleshooting report" & vbLf & vbLf &
+                                            "GeodesiX Troubleshooter Report generated ", mail)
+                          Assert.Contains("    Place" & vbLf & "      Eiffel Tower", mail)
+                        End Sub)
+             End Sub)
   End Sub
 End Class

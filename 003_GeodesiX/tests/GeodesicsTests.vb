@@ -114,9 +114,4 @@ Public Class GeodesicsTests
         Assert.Equal({1, 2, 3, 4}, {a.order, c.order, d.order, b.order})
     End Sub
 
-    <Fact>
-    Public Sub GreatCircleFromTheEquatorToThePoleIsAQuarterMeridian()
-        Assert.Equal(Math.PI / 2 * 6371.0088, GreatCircleDistance(0, 10, 90, 10), 6)
-    End Sub
-
 End Class

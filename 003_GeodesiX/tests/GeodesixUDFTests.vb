@@ -141,6 +141,25 @@ Public Class GeodesixUDFTests
                           Host.Cell("=Geodesix(""drawcircle"",1,999,2.29,100,""c"",""FF0000"",0.5,2,""00FF00"",0.3)").ToString)
     End Sub
 
+    ''' <summary>Each drawing request sends its script, with its arguments, to the map.</summary>
+    <Fact>
+    Public Sub GeodesixDrawingRequestsSendTheirScripts()
+        For Each request In {({"""drawpolygon"",2,""48,2;49,3;48,3"",""p"",""FF0000"",0.5,2,""00FF00"",0.3", "DrawPolygon(2,[48,2,49,3,48,3],'p','FF0000',0.5,2,'00FF00',0.3)"}),
+                             ({"""drawpolyline"",3,""48,2;49,3"",""l"",""0000FF"",1,4", "DrawPolygon(3,[48,2,49,3],'l','0000FF',1,4)"}),
+                             ({"""drawdirections"",4,""48.85,2.29;51.5,-0.12"",""walking"",""FF0000"",0.5,2,""true"",""false""", "DrawDirections(4,[48.85,2.29,51.5,-0.12],'walking','FF0000',0.5,2,true,false)"}),
+                             ({"""drawline"",5,48,2,49,3,""ln"",""00FF00"",0.5,2", "DrawPolygon(5,[48,2,49,3],'ln','00FF00',0.5,2)"}),
+                             ({"""drawmarker"",6,48.85,2.29,""pin.png"",""m""", "DrawMarker(6,48.85,2.29,'pin.png','m')"}),
+                             ({"""drawinfowindow"",7,48.85,2.29,""<b>it's</b>""", "DrawInfoWindow(7,48.85,2.29,'<b>it\'s</b>')"}),
+                             ({"""overlay"",2,""false""", "Overlay(2,'false')"})}
+            Host.Cell("=Geodesix(" & request(0) & ")")
+            Assert.Equal(request(1), Host.OnUI(Function() Host.AddIn.Browser.Scripts.Last))
+        Next
+        Assert.StartsWith("! System.ArgumentException: latitude(2) must be between -180 and 180",
+                          Host.Cell("=Geodesix(""drawpolyline"",3,""48,2;999,3"",""l"",""0000FF"",1,4)").ToString)
+        Assert.StartsWith("! System.ArgumentException: mode must be one of 'walking', 'driving', 'bicycling': 'flying'",
+                          Host.Cell("=Geodesix(""drawdirections"",4,""48,2;49,3"",""flying"",""FF0000"",0.5,2,""true"",""false"")").ToString)
+    End Sub
+
     ''' <summary>A call repeated within a second is not run again, unless the first one failed.</summary>
     <Fact>
     Public Sub GeodesixDuplicateCallsAndFailedCallReset()

@@ -107,3 +107,32 @@ Public Module Host
                     End Function)
     End Function
 End Module
+
+''' <summary>
+''' The "ServiceURL" collection. The user's values under HKCU\Software\GeodesiX and GeodesiX's saved
+''' settings are read before its first test and put back after its last.
+''' </summary>
+<CollectionDefinition("ServiceURL")>
+Public Class ServiceURLCollection
+    Implements ICollectionFixture(Of UserSettings)
+End Class
+
+Public Class UserSettings
+    Implements IDisposable
+    Private Shared ReadOnly Names As String() = {"Key", "ServiceURL", "Language", "Region"}
+    Private ReadOnly Values As Object() = Names.Select(Function(n) Registry.GetValue("HKEY_CURRENT_USER\Software\GeodesiX", n, Nothing)).ToArray
+    Private ReadOnly Saved As Dictionary(Of String, Object) = GeodesiX.My.MySettings.Default.Properties.Cast(Of Configuration.SettingsProperty).ToDictionary(
+        Function(p) p.Name, Function(p) GeodesiX.My.MySettings.Default(p.Name))
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Using key = Registry.CurrentUser.CreateSubKey("Software\GeodesiX")
+            For i = 0 To Names.Length - 1
+                If Values(i) Is Nothing Then key.DeleteValue(Names(i), False) Else key.SetValue(Names(i), Values(i))
+            Next
+        End Using
+        For Each setting In Saved
+            GeodesiX.My.MySettings.Default(setting.Key) = setting.Value
+        Next
+        GeodesiX.My.MySettings.Default.Save()
+    End Sub
+End Class
