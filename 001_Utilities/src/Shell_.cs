@@ -7,8 +7,8 @@ namespace Utilities
         public static int Shell(string command, string arguments = "", ProcessWindowStyle windowstyle = ProcessWindowStyle.Minimized, bool Wait = false, bool UseShellExecute = false, int Timeout = -1)
         {
             int function_return_value = default;
-            // Starts the process without capturing its output; the Process object is never
-            // disposed here.
+            // Starts the process without capturing its output; the Process object is disposed
+            // before the call returns.
             var proc = System.Diagnostics.Process.Start(new ProcessStartInfo(command)
             {
                 Arguments = arguments,
@@ -18,7 +18,9 @@ namespace Utilities
                 CreateNoWindow = false
             });
 
-            if (Wait)
+            // With shell execution, a document opened by a program that is already running starts
+            // no process, and there is nothing to wait for.
+            if (Wait && proc != null)
             {
                 // A timeout of -1 waits indefinitely; otherwise it waits up to Timeout
                 // milliseconds and returns even if the program is still running.
@@ -27,6 +29,7 @@ namespace Utilities
                 else
                     proc.WaitForExit(Timeout);
             }
+            proc?.Dispose();
             // Always returns 0, whether or not the program finished or failed.
             return function_return_value;
         }

@@ -54,7 +54,7 @@ Public Class mainform
       If Not Utilities.Administrator_.Administrator() Then
         AddText("Not runnning as administrator; this might fail")
       End If
-      key = Utilities.Registry.HKEYCurrentUser()
+      key = Utilities.Registry.HKEYLocalMachine()
       key = key.OpenSubKey("Software\Microsoft\Active Setup\Installed Components", False)
       If key Is Nothing Then
         AddError("Active Install missing: 'HKEY_LOCAL_MACHINE_Software\Microsoft\Active Setup\Installed Components' not found")
@@ -163,7 +163,7 @@ Public Class mainform
                 End If
               Next
               If installed Then
-                AddText("  GeodesiX is correctly installed at iteration " & iteration, txtAddinStatus)
+                AddText("  GeodesiX is correctly installed at " & entry, txtAddinStatus)
               Else
                 If iteration = -1 Then
                   entry = "OPEN"
@@ -338,7 +338,6 @@ Public Class mainform
     Try
       WorkOn(txtMyDocuments)
       txtMyDocuments.Text = Utilities.GetMyDocuments_.GetMyDocuments()
-      txtXlVersion.Text = excel.version
     Catch ex As Exception
       HandleWarning(ex)
     End Try
@@ -792,6 +791,9 @@ Public Class mainform
   End Sub
 
   Public Sub RunTests()
+    ' Run again is off until the run ends, as AddText's DoEvents would let a click on it start a
+    ' second run inside this one.
+    RunToolStripMenuItem.Enabled = False
     Try
       ' Sets a target box before anything can call AddText.
       WorkOn(txtMessages)
@@ -824,6 +826,8 @@ Public Class mainform
     Catch ex As Exception
       StopProgress()
       AddText("RunTests failed " & ex.Message, txtMessages)
+    Finally
+      RunToolStripMenuItem.Enabled = True
     End Try
   End Sub
 

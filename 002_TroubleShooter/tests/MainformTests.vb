@@ -14,7 +14,7 @@ Imports Xunit
 ''' timer and their captions kept in Boxes.
 ''' </summary>
 Public Class MainformTests
-  Private Shared ReadOnly Keys As String() = {"Software\Microsoft\Office", "Software\Microsoft\Active Setup", "Software\GeodesiX"}
+  Private Shared ReadOnly Keys As (Hive As RegistryKey, Name As String)() = {(Registry.CurrentUser, "Software\Microsoft\Office"), (Registry.LocalMachine, "Software\Microsoft\Active Setup"), (Registry.CurrentUser, "Software\GeodesiX")}
   Private Const Aside As String = "Software\TroubleShooter.Tests"
   Private ReadOnly Boxes As New List(Of String)
   Private SaveAs As String = ""
@@ -22,9 +22,9 @@ Public Class MainformTests
   Private Sub WithForm(job As Action(Of mainform), Optional timer As Boolean = False)
     Dim hkcu = Registry.CurrentUser
     hkcu.DeleteSubKeyTree(Aside, False)
-    For Each name In Keys
-      Using source = hkcu.OpenSubKey(name)
-        If source IsNot Nothing Then CopyKey(source, hkcu.CreateSubKey(Aside & "\" & name))
+    For Each key In Keys
+      Using source = key.Hive.OpenSubKey(key.Name)
+        If source IsNot Nothing Then CopyKey(source, hkcu.CreateSubKey(Aside & "\" & key.Hive.Name & "\" & key.Name))
       End Using
     Next
     Dim saved = SynchronizationContext.Current
@@ -41,10 +41,10 @@ Public Class MainformTests
       form.Close()
       form.Dispose()
       SynchronizationContext.SetSynchronizationContext(saved)
-      For Each name In Keys
-        hkcu.DeleteSubKeyTree(name, False)
-        Using source = hkcu.OpenSubKey(Aside & "\" & name)
-          If source IsNot Nothing Then CopyKey(source, hkcu.CreateSubKey(name))
+      For Each key In Keys
+        key.Hive.DeleteSubKeyTree(key.Name, False)
+        Using source = hkcu.OpenSubKey(Aside & "\" & key.Hive.Name & "\" & key.Name)
+          If source IsNot Nothing Then CopyKey(source, key.Hive.CreateSubKey(key.Name))
         End Using
       Next
       hkcu.DeleteSubKeyTree(Aside, False)
@@ -90,6 +90,13 @@ Public Class MainformTests
   <Fact>
   Public Sub TimerRunsEveryDiagnosticToTheSummaryAndRunAgainRepeatsThem()
     WithForm(Sub(form)
+               ' A click on Run again in the middle of a run starts no second run inside it.
+               Dim clicked = False
+               AddHandler form.txtWinVersion.TextChanged, Sub()
+                                                            If clicked OrElse form.txtWinVersion.Text = "" Then Return
+                                                            clicked = True
+                                                            form.RunToolStripMenuItem.PerformClick()
+                                                          End Sub
                Dim watch = Stopwatch.StartNew
                While Not form.txtMessages.Text.Contains("fixe(s)") AndAlso watch.ElapsedMilliseconds < 120000
                  Application.DoEvents()
@@ -207,23 +214,23 @@ Public Class MainformTests
   Public Sub ActiveSetupEntryIsLookedFor()
     WithForm(Sub(form)
                Dim components = "Software\Microsoft\Active Setup\Installed Components"
-               Registry.CurrentUser.DeleteSubKeyTree(components, False)
+               Registry.LocalMachine.DeleteSubKeyTree(components, False)
                form.ActiveInstall(form.tbpActiveInstall)
                Assert.Contains("ERROR in Active Install: Active Install missing", form.txtMessages.Text)
 
-               Registry.CurrentUser.CreateSubKey(components).Close()
+               Registry.LocalMachine.CreateSubKey(components).Close()
                form.ClearAll()
                form.ActiveInstall(form.tbpActiveInstall)
                Assert.Contains("Active Install entry for GeodesiX not found", form.txtActiveInstallStatus.Text)
 
-               Using entry = Registry.CurrentUser.CreateSubKey(components & "\GeodesiX")
+               Using entry = Registry.LocalMachine.CreateSubKey(components & "\GeodesiX")
                  entry.SetValue("StubPath", "old")
                End Using
                form.ClearAll()
                form.ActiveInstall(form.tbpActiveInstall)
                Dim expected = """" & Utilities.GetExecutingPath_.GetExecutingPath() & "\UDFInstaller"" install GeodesiX"
                Assert.Contains("Changed to " & expected, form.txtMessages.Text)
-               Using entry = Registry.CurrentUser.OpenSubKey(components & "\GeodesiX")
+               Using entry = Registry.LocalMachine.OpenSubKey(components & "\GeodesiX")
                  Assert.Equal(expected, entry.GetValue("StubPath"))
                End Using
              End Sub)

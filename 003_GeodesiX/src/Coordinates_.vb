@@ -19,12 +19,15 @@ Module Coordinates_
 
     Function TryParseCoordinates(coordinates As String, ByRef latitude As Double, ByRef longitude As Double) As Boolean
         Dim sep As Char = LISTSEP
+        Dim culture As CultureInfo = CultureInfo.CurrentCulture
         ' The list separator is tried first, because in decimal-comma locales commas sit inside
-        ' the numbers.
+        ' the numbers. A pair joined by "," where that is not the list separator is the invariant
+        ' form that InvariantCoordinates gives, with "." decimals.
         If coordinates.Contains(LISTSEP) Then
             sep = LISTSEP
         ElseIf coordinates.Contains(",") Then
             sep = ","c
+            culture = CultureInfo.InvariantCulture
         Else
             Return False
         End If
@@ -33,8 +36,8 @@ Module Coordinates_
 
         Dim lat As Double
         Dim lon As Double
-        ' Exactly two parts are required, each parsed with the current culture.
-        If coord.Length = 2 AndAlso Double.TryParse(coord(0), lat) AndAlso Double.TryParse(coord(1), lon) Then
+        ' Exactly two parts are required, each parsed with that culture.
+        If coord.Length = 2 AndAlso Double.TryParse(coord(0), NumberStyles.Float Or NumberStyles.AllowThousands, culture, lat) AndAlso Double.TryParse(coord(1), NumberStyles.Float Or NumberStyles.AllowThousands, culture, lon) Then
             latitude = lat
             longitude = lon
             Return True

@@ -664,7 +664,7 @@ Public Class GeodesixUDF
                     mode = "driving"
                 Case Else
                     result = mode + "?"
-                    mode = ""
+                    Return result
             End Select
 
             ' As in Geocode, a completed cached query is answered directly. Otherwise the query is

@@ -101,8 +101,7 @@ Public Class GoogleMap
     End Sub
 
     Private Sub Browser_NewWindowRequested(sender As Object, e As CoreWebView2NewWindowRequestedEventArgs)
-        e.GetDeferral()
-        Stop
+        e.GetDeferral().Complete()
     End Sub
 
     Private Sub Browser_KeyUp(sender As Object, e As KeyEventArgs)
@@ -151,6 +150,11 @@ Public Class GoogleMap
         btnRefresh.Enabled = URL <> ""
         Progress.Visible = False
         RaiseEvent Navigated()
+        _Loaded = True
+        For Each waiting As String In _Pending
+            Browser.ExecuteScriptAsync(waiting)
+        Next
+        _Pending.Clear()
         If Debugger.IsAttached Then
             Browser.CoreWebView2.OpenDevToolsWindow()
         End If
@@ -206,7 +210,12 @@ Public Class GoogleMap
 
     Private Sub txtAddress_KeyDown(sender As Object, e As KeyEventArgs) Handles txtAddress.KeyDown
         If e.KeyCode = Keys.Enter Then
-            NavigateURL(txtAddress.Text)
+            ' The box shows the full address, scheme included, once a page has loaded.
+            If txtAddress.Text.Contains("://") Then
+                Navigate(txtAddress.Text)
+            Else
+                NavigateURL(txtAddress.Text)
+            End If
         End If
     End Sub
 
@@ -285,7 +294,9 @@ Public Class GoogleMap
         Navigate2(url, "url")
     End Sub
 
+    Dim _MapFile As String = ""
     Public Sub NavigateMap(filename As String, pagename As String)
+        _MapFile = filename
         Dim _url = "file://" & filename
         AddURLParm(_url, "api", My.Settings.GoogleMapsURI)     ' "https://maps.googleapis.com/maps/api/js")
         AddURlParm(_url, "version", My.Settings.GoogleMapsVersion)
@@ -321,9 +332,10 @@ Public Class GoogleMap
         End Try
 
         Try
-            ' This is set before navigation is attempted, and RunScript relies on it to decide
-            ' whether to load the geocoder page.
+            ' These are set before navigation is attempted, and RunScript relies on them to decide
+            ' whether to load the geocoder page and whether its script waits for the page.
             _Showing = pagename
+            _Loaded = False
             If My.Settings.LogLevel = "Debug" OrElse My.Settings.LogLevel = "Trace" Then
                 safeURL = url
                 Dim i = safeURL.IndexOf("key=")
@@ -344,7 +356,8 @@ Public Class GoogleMap
     End Sub
 
     Public Sub RefreshMap()
-        Browser.Refresh()
+        ' The map page is loaded again, so that it takes the current language and region.
+        If Showing <> "url" AndAlso _MapFile <> "" Then NavigateMap(_MapFile, Showing)
     End Sub
 
     Public Property RegionBias As String
@@ -366,13 +379,15 @@ Public Class GoogleMap
         End Set
     End Property
 
+    Dim _Loaded As Boolean = False
+    Private ReadOnly _Pending As New List(Of String)
     Public Sub RunScript(func As String, ParamArray args() As Object)
         ' Converts parameters to a JavaScript argument list
         Dim _args As New StringBuilder
         ' Booleans become true or false. A string starting with "[" is passed raw as an array
         ' literal. Other strings are quoted, with backslash, apostrophe and line breaks escaped.
-        ' Everything else goes in through ToString. Example: RunScript("f", "a'b", True, 3, "[1,2]") gives
-        ' f('a\'b',true,3,[1,2]).
+        ' Everything else goes in through ToString with the invariant culture, so 0.5 stays 0.5.
+        ' Example: RunScript("f", "a'b", True, 3, "[1,2]") gives f('a\'b',true,3,[1,2]).
         For i As Integer = 0 To args.Count - 1
             Select Case True
                 Case TypeOf args(i) Is Boolean
@@ -386,7 +401,7 @@ Public Class GoogleMap
                     _args.Append(args(i).ToString().Replace("\", "\\").Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n"))
                     _args.Append("'")
                 Case Else
-                    _args.Append(args(i))
+                    _args.Append(Convert.ToString(args(i), Globalization.CultureInfo.InvariantCulture))
             End Select
             If i < args.Count - 1 Then
                 _args.Append(",")
@@ -396,11 +411,15 @@ Public Class GoogleMap
         Dim script = $"{func}({_args.ToString()})"
         Logger.Debug($"RunScript {script}")
         ' The named function is expected on the geocoder page, so any other page is replaced by it
-        ' first.
+        ' first. Until a page has loaded, its scripts wait for NavigationCompleted.
         If Showing <> "geocoder" Then
             ShowDefaultGeocoder()
         End If
-        Browser.ExecuteScriptAsync(script)
+        If _Loaded Then
+            Browser.ExecuteScriptAsync(script)
+        Else
+            _Pending.Add(script)
+        End If
     End Sub
 
     Public Sub ShowDefaultGeocoder()
@@ -435,7 +454,7 @@ Public Class GoogleMap
             Return Browser.Source.ToString()
         End Get
         Set(value As String)
-            txtAddress.Text = URL
+            txtAddress.Text = value
             RaiseEvent SourceChanged(value)
         End Set
     End Property

@@ -73,8 +73,8 @@ Public Class Legend
                 Dim temp As Double = MaxHeat - (i - 1) * (MaxHeat - MinHeat) / (Ticks - 1)
                 If temp <> 0 Then
                     ' Precision ends up as the decade of the smallest non-zero label, e.g. 0.25
-                    ' gives Log10 -0.60, which rounds to -1.
-                    Dim P As Integer = CInt(Math.Log10(Math.Abs(temp)))
+                    ' gives Log10 -0.60, whose floor is -1, and 0.05 gives -1.30, whose floor is -2.
+                    Dim P As Integer = CInt(Math.Floor(Math.Log10(Math.Abs(temp))))
                     If P < Precision Then Precision = P
                 End If
                 T(i) = temp
@@ -143,7 +143,9 @@ Public Class Legend
                 ' The heat varies from the top down
                 Dim colour As Color = HeatToColour(MaxHeat - h * (MaxHeat - MinHeat) / (p3 - 1), MinHeat, MaxHeat)
                 ' The top row gets MaxHeat and the bottom row gets MinHeat.
-                g.FillRectangle(New SolidBrush(colour), New Rectangle(New Point(Margin, p2 + h), s))
+                Using brush As New SolidBrush(colour)
+                    g.FillRectangle(brush, New Rectangle(New Point(Margin, p2 + h), s))
+                End Using
             Next h
 
             Dim tt = New GraphicsPath
@@ -179,7 +181,9 @@ Public Class Legend
         ps.AddLine(x3, y3, x4, y4)
         ps.AddLine(x4, y4, x1, y1)
         ps.CloseFigure()
-        g.FillPath(New SolidBrush(colour), ps)
+        Using brush As New SolidBrush(colour)
+            g.FillPath(brush, ps)
+        End Using
     End Sub
 
 End Class

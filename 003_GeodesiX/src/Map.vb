@@ -68,7 +68,7 @@ Partial Friend Class Map
 	End Sub
 
 	Public Sub DrawDirections(ByVal id As Integer, ByVal points As Double(), ByVal mode As String, ByVal strokecolour As String, ByVal strokeopacity As Double, ByVal strokeweight As Integer, ByVal suppressInfoWindows As Boolean, ByVal suppressMarkers As Boolean)
-		GoogleMap.RunScript("DrawDirections", id, "[" & String.Join(",", points.Select(Function(p) p)) & "]", mode, strokecolour, strokeopacity, strokeweight, suppressInfoWindows, suppressMarkers)
+		GoogleMap.RunScript("DrawDirections", id, "[" & String.Join(",", points.Select(Function(p) p.ToString(System.Globalization.CultureInfo.InvariantCulture))) & "]", mode, strokecolour, strokeopacity, strokeweight, suppressInfoWindows, suppressMarkers)
 	End Sub
 
 	Public Sub DrawLegend(ByVal id As Integer, ByVal htmlurl As String, ByVal quadrant As String)
@@ -125,7 +125,7 @@ Partial Friend Class Map
 						points(i * 2 + 1) = Double.Parse(parts(0), System.Globalization.CultureInfo.InvariantCulture)
 					Next
 					scoords = jss.Serialize(points)
-					args = New String() {CStr(id), scoords, text, strokecolour, CStr(strokeopacity), CStr(strokeweight), fillcolour, CStr(fillopacity)}
+					args = New String() {CStr(id), scoords, text, strokecolour, strokeopacity.ToString(System.Globalization.CultureInfo.InvariantCulture), CStr(strokeweight), fillcolour, fillopacity.ToString(System.Globalization.CultureInfo.InvariantCulture)}
 					' Every coordinates element becomes its own DrawPolygon call with the same id.
 					' A placemark with several rings draws several polygons.
 					Me.GoogleMap.RunScript("DrawPolygon", args)

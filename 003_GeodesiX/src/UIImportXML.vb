@@ -95,13 +95,12 @@ Public Class UIImportXML
         Get
             Dim fs As New List(Of Formula)
             For i As Integer = 0 To dgvFormulas.Rows.Count - 1
-                ' A cell never edited holds Nothing, so ToString throws and the whole row is
-                ' skipped. This drops the grid's blank new-entry row and any row with an untouched
-                ' cell.
+                ' A cell never edited holds Nothing, which reads as empty. The grid's blank
+                ' new-entry row has no name and is skipped.
                 Try
-                    Dim name As String = dgvFormulas.Rows(i).Cells("colName").Value.ToString()
-                    Dim formulaText As String = dgvFormulas.Rows(i).Cells("colFormula").Value.ToString()
-                    Dim rename As String = dgvFormulas.Rows(i).Cells("colRename").Value.ToString()
+                    Dim name As String = Convert.ToString(dgvFormulas.Rows(i).Cells("colName").Value)
+                    Dim formulaText As String = Convert.ToString(dgvFormulas.Rows(i).Cells("colFormula").Value)
+                    Dim rename As String = Convert.ToString(dgvFormulas.Rows(i).Cells("colRename").Value)
                     ' A row is kept only with a name plus a formula or a rename.
                     If String.IsNullOrEmpty(name) = False AndAlso (String.IsNullOrEmpty(formulaText) = False OrElse String.IsNullOrEmpty(rename) = False) Then
                         fs.Add(New Formula(name, formulaText, rename))

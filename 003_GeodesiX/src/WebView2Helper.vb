@@ -25,7 +25,7 @@ Public Class WebView2Helper
         Dim userFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "WindowsFormsWebView2")
 
         'environment options
-        Dim enviroOpts As New CoreWebView2EnvironmentOptions("–incognito ")
+        Dim enviroOpts As New CoreWebView2EnvironmentOptions("--incognito ")
 
         'Configure the WebView2 environment
         Dim env_ As Task(Of CoreWebView2Environment) = CoreWebView2Environment.CreateAsync(Nothing, userFolder, enviroOpts)
@@ -34,6 +34,11 @@ Public Class WebView2Helper
         Dim mainScheduler As TaskScheduler = TaskScheduler.FromCurrentSynchronizationContext()
         'When environment and scheduler are ready, create the WebView2 instance
         env_.ContinueWith(Sub(t)
+                              ' Without an environment there is no browser; the error is logged.
+                              If t.IsFaulted Then
+                                  Utilities.CustomLog.Logger.Error("Creating the browser environment failed {0}", t.Exception.InnerException)
+                                  Return
+                              End If
                               Dim env As CoreWebView2Environment = env_.Result
                               _Browser = New WebView2
                               _Browser.EnsureCoreWebView2Async(env)

@@ -37,6 +37,20 @@ Public Class GeodesixUDFTests
         Return Host.OnUI(Function() Host.AddIn.Browser.Scripts.Where(Function(s) s.StartsWith(start)).Count)
     End Function
 
+    ''' <summary>Runs job on the UI thread in German, where "," is the decimal separator and ";"
+    ''' the list separator.</summary>
+    Private Shared Sub InGerman(job As Action)
+        Host.OnUI(Sub()
+                      Dim saved = Thread.CurrentThread.CurrentCulture
+                      Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                      Try
+                          job()
+                      Finally
+                          Thread.CurrentThread.CurrentCulture = saved
+                      End Try
+                  End Sub)
+    End Sub
+
     <Theory>
     <InlineData("=Colour(""FF8000"",""rgb"")", "255,128,0")>
     <InlineData("=Heat(5,0,10)", "00FF00")>
@@ -52,6 +66,8 @@ Public Class GeodesixUDFTests
         Assert.Equal(340.96, CDbl(Host.Cell("=GreatCircleDistance(48.85,2.29,51.5,-0.12)")), 2)
         Assert.Equal(340.96, CDbl(Host.Cell("=GreatCircleDistance2(""48.85,2.29"",""51.5,-0.12"")")), 2)
         Assert.Equal("", Host.Cell("=GreatCircleDistance2(""Fetching..."",""51.5,-0.12"")"))
+        ' A pair joined by "," keeps its "." decimals where "." groups thousands.
+        InGerman(Sub() Assert.Equal(340.96, CDbl(Host.Cell("=GreatCircleDistance2(""48.85,2.29"",""51.5,-0.12"")")), 2))
     End Sub
 
     <Fact>
@@ -100,7 +116,8 @@ Public Class GeodesixUDFTests
     Public Sub TravelModes()
         Const travel = "=Travel(""distance"",""Berlin"",""Rome"","
         SetCells({{travel & """driving"")", travel & """"")", travel & """flying"")"}})
-        Assert.True(Host.WaitFor(Function() {1, 2, 3}.All(Function(c) "1182550".Equals(Value(1, c)))))
+        Assert.True(Host.WaitFor(Function() {1, 2}.All(Function(c) "1182550".Equals(Value(1, c)))))
+        Assert.Equal("flying?", Value(1, 3))
     End Sub
 
     <Fact>
@@ -154,6 +171,11 @@ Public Class GeodesixUDFTests
             Host.Cell("=Geodesix(" & request(0) & ")")
             Assert.Equal(request(1), Host.OnUI(Function() Host.AddIn.Browser.Scripts.Last))
         Next
+        ' Where "," is the decimal separator the page still gets "." decimals.
+        InGerman(Sub()
+                     Host.Cell("=Geodesix(""drawdirections"",8,""48,85;2,29;51,5;-0,12"",""walking"",""FF0000"",0.5,2,""true"",""false"")")
+                     Assert.Equal("DrawDirections(8,[48.85,2.29,51.5,-0.12],'walking','FF0000',0.5,2,true,false)", Host.AddIn.Browser.Scripts.Last)
+                 End Sub)
         Assert.StartsWith("! System.ArgumentException: latitude(2) must be between -180 and 180",
                           Host.Cell("=Geodesix(""drawpolyline"",3,""48,2;999,3"",""l"",""0000FF"",1,4)").ToString)
         Assert.StartsWith("! System.ArgumentException: mode must be one of 'walking', 'driving', 'bicycling': 'flying'",

@@ -112,6 +112,10 @@ Public Class MapTests
             Bar.txtAddress.Text = "www.example.com"
             Press(Bar.txtAddress, Keys.Enter, False)
             Assert.Equal("https://www.example.com/", Source())
+            ' The box now shows the full address, which Enter takes as it is.
+            Assert.Equal(Source(), Bar.txtAddress.Text)
+            Press(Bar.txtAddress, Keys.Enter, False)
+            Assert.Equal("https://www.example.com/", Source())
             ' Nothing answers here, so the status bar tells why.
             Assert.True(Bar.StatusBar.Visible AndAlso Bar.StatusText.Visible)
             Assert.Equal("HostNameNotResolved", Bar.StatusText.Text)
@@ -140,6 +144,8 @@ Public Class MapTests
             CType(options.AcceptButton, Button).PerformClick()
             Assert.Null(OpenForm(Of UIOptions)())
             Assert.Equal({"de", "CH", "de", "CH"}, {Pane.Language, Pane.RegionBias, Settings.Language, Settings.Region})
+            ' The map page is loaded again with them.
+            Assert.Contains("&language=de&region=CH&", Source())
 
             Pane.HelpState("false")
             Assert.Null(OpenForm(Of UIMapHelp)())
@@ -249,14 +255,16 @@ Public Class MapTests
         Dim ui As UIImportXML = Nothing
         Host.OnUI(Sub()
             ui = OpenImport(xml)
-            ui.dgvFormulas.Rows.Add("pop", "?/1000", "popk")
+            ' Cells left untouched are empty.
+            ui.dgvFormulas.Rows.Add("pop", "?/1000")
+            ui.dgvFormulas.Rows.Add("n", Nothing, "city")
             ui.btnOK.PerformClick()
             Assert.Null(OpenForm(Of UIImportXML)())
-            Assert.Equal("n,coordinates,latitude,longitude,popk|Paris,,48.85,2.35,=2100000/1000|Rome,,41.9,12.5,=2800000/1000",
+            Assert.Equal("city,coordinates,latitude,longitude,pop|Paris,,48.85,2.35,=2100000/1000|Rome,,41.9,12.5,=2800000/1000",
                          MapRulesTests.Table(Host.Excel.ActiveWorkbook.Worksheets("geoimport")))
             ' The formulas are saved, and come back with the dialog.
             ui = OpenImport(xml)
-            Assert.Contains(ui.dgvFormulas.Rows.Cast(Of DataGridViewRow), Function(r) "popk".Equals(r.Cells(2).Value))
+            Assert.Contains(ui.dgvFormulas.Rows.Cast(Of DataGridViewRow), Function(r) "city".Equals(r.Cells(2).Value))
             sheets = Host.Excel.ActiveWorkbook.Worksheets.Count
             ui.btnCancel.PerformClick()
             Assert.Null(OpenForm(Of UIImportXML)())
@@ -355,6 +363,8 @@ Public Class MapRulesTests
         Assert.Equal(plain.Height + titleHeight + 7, titled.Height)
         Assert.Equal(plain.Height, wide.Height)
         Assert.True(titled.Width > plain.Width AndAlso wide.Width > plain.Width)
+        ' Labels 0.20 to 0.00 need two decimals, 0.4 to 0.0 one.
+        Assert.True(New Legend With {.MaxHeat = 0.2}.BitMap.Width > New Legend With {.MaxHeat = 0.4}.BitMap.Width)
 
         ' The scale runs from the top heat down to the bottom one, with a label right of it at each
         ' tick.

@@ -102,7 +102,13 @@ namespace Microsoft.Web.WebView2.Core
     {
         CoreWebView2NewWindowRequestedEventArgs() { }
 
-        public void GetDeferral() { }
+        public CoreWebView2Deferral GetDeferral() => new CoreWebView2Deferral();
+    }
+
+    // Without a script engine no request waits on the deferral.
+    public class CoreWebView2Deferral
+    {
+        public void Complete() { }
     }
 
     public class CoreWebView2WebMessageReceivedEventArgs : EventArgs
