@@ -36,8 +36,11 @@ Public Class GoogleMap
             Dim regedit = Utilities.Registry.HKEYCurrentUser()
             Dim key1 = regedit.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Internet Settings\Zones\0", True)
             key1.SetValue("1400", 0)
+            key1.Dispose()
             Dim key2 = regedit.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Internet Settings\Lockdown_Zones\0", True)
             key2.SetValue("1400", 0)
+            key2.Dispose()
+            regedit.Dispose()
         Catch ex As Exception
             Logger.[Error]("Couldn't set registry key for javascript")
         End Try

@@ -109,6 +109,7 @@ Public Class Legend
 
             ' Dispose bitmap and graphics
             g.Dispose()
+            B.Dispose()
 
             ' Create bitmap for target image
             B = New Bitmap(iRight, iBottom)
@@ -167,6 +168,10 @@ Public Class Legend
             FillParallelogram(g, Color.FromArgb(255, 88, 88, 88), 0, iBottom - 1, iRight - 1, iBottom - 1, iRight - 1 - borderwidth, iBottom - 1 - borderwidth, borderwidth, iBottom - 1 - borderwidth)
             FillParallelogram(g, Color.FromArgb(255, 211, 211, 211), 0, 1, 0, iBottom - 1, borderwidth, iBottom - 1 - borderwidth, borderwidth, borderwidth)
 
+            g.Dispose()
+            TitleFont.Dispose()
+            LegendFont.Dispose()
+
             Return B
 
         End Get
@@ -184,6 +189,7 @@ Public Class Legend
         Using brush As New SolidBrush(colour)
             g.FillPath(brush, ps)
         End Using
+        ps.Dispose()
     End Sub
 
 End Class

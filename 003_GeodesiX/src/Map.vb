@@ -39,8 +39,11 @@ Partial Friend Class Map
 			Exit Sub
 		End If
 
-		' The .html extension lets the browser render the file as a page.
-		Dim sTemp = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), "html")
+		' The .html extension lets the browser render the file as a page. The empty file that
+		' GetTempFileName makes is only needed for its name.
+		Dim sTempFile = IO.Path.GetTempFileName()
+		Dim sTemp = IO.Path.ChangeExtension(sTempFile, "html")
+		IO.File.Delete(sTempFile)
 		Dim exportGeoJson = New ExportGeoJson(excel, sheetname, "", ReadFile_.ReadFile(IO.Path.Combine(GetExecutingPath_.GetExecutingPath(), "templates", "web.template.html")))
 
 		' The three includes come before Transform, and features.js only after it. Keep this
@@ -249,6 +252,7 @@ Partial Friend Class Map
             ' too low, so subtracting 25 brings the capture back to the map's top-left corner. The
             ' 25 must match the toolstrip height.
             gfx.CopyFromScreen(pnt.X, pnt.Y - 25, 0, 0, GoogleMap.Bounds.Size, CopyPixelOperation.SourceCopy)
+            gfx.Dispose()
             Clipboard.SetImage(bmp)
         Catch ex As Exception
             HandleError(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)

@@ -41,7 +41,7 @@ Public Class WebView2Helper
                               End If
                               Dim env As CoreWebView2Environment = env_.Result
                               _Browser = New WebView2
-                              _Browser.EnsureCoreWebView2Async(env)
+                              _Browser.EnsureCoreWebView2Async(env).ContinueWith(Sub(c) Utilities.CustomLog.Logger.Error("Initialising the browser failed {0}", c.Exception.InnerException), TaskContinuationOptions.OnlyOnFaulted)
                           End Sub, mainScheduler)
     End Sub
 
