@@ -20,7 +20,7 @@ namespace Utilities
         }
     }
 
-    public static class GetExcelPath__
+    public static class GetExcelPath_
     {
         /// <summary>
         /// The first EXCEL.EXE under Microsoft Office in the Program Files folders, "" when there is none.
@@ -51,7 +51,7 @@ namespace Utilities
         }
     }
 
-    public static class _ApplicationPath
+    public static class ApplicationPath_
     {
         /// <summary>
         /// The same folder with a trailing separator, so file names join straight onto it.

@@ -836,7 +836,7 @@ Public Class mainform
     ' does, because KillExcel below ends every Excel process.
     If Process.GetProcessesByName("EXCEL").GetUpperBound(0) < 0 OrElse Utilities.Msgs_.ShowBox("This will kill all Excel applications, without saving!" & vbCrLf & "Proceeed ?", "Excel might be active!", MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) = System.Windows.Forms.DialogResult.OK Then
       StartProgress("Locating Excel version...")
-      excelpath = Utilities.GetExcelPath__.GetExcelPath()
+      excelpath = Utilities.GetExcelPath_.GetExcelPath()
       StopProgress()
       If excelpath = "" Then
         Utilities.Msgs_.ShowBox("Can't find EXCEL.EXE in Program Files!", "MS Office not installed", MessageBoxButtons.OK, MessageBoxIcon.None)

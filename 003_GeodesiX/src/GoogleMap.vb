@@ -430,7 +430,7 @@ Public Class GoogleMap
         Try
             ' ApplicationPath is joined without a separator, so it must end with one. A missing
             ' file is reported and nothing is navigated.
-            url = _ApplicationPath.ApplicationPath() & "Geocoder.htm"
+            url = ApplicationPath_.ApplicationPath() & "Geocoder.htm"
             If Not My.Computer.FileSystem.FileExists(url) Then
                 Throw New InvalidOperationException(url & " not found. Please re-install GeodesiX")
             End If

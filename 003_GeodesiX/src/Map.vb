@@ -163,7 +163,7 @@ Partial Friend Class Map
     Public Sub ShowFlight(ByVal latitude1 As Double, ByVal longitude1 As Double, ByVal latitude2 As Double, ByVal longitude2 As Double)
 
         ' ApplicationPath is joined without a separator, so it must end with one.
-        Dim dest As String = _ApplicationPath.ApplicationPath() & "FlightPath.htm"
+        Dim dest As String = ApplicationPath_.ApplicationPath() & "FlightPath.htm"
         If Not My.Computer.FileSystem.FileExists(dest) Then
             Throw New InvalidOperationException($"{dest} not found. Please re-install GeodesiX")
         End If
@@ -190,7 +190,7 @@ Partial Friend Class Map
 			Dim o = Google.OpenLocationCode.OpenLocationCode.Decode(location)
 			location = $"{o.CenterLatitude}{Utilities.Constants.LISTSEP}{o.CenterLongitude}"
 		End If
-		Dim dest As String = Utilities._ApplicationPath.ApplicationPath() & "Geocoder.htm"
+		Dim dest As String = Utilities.ApplicationPath_.ApplicationPath() & "Geocoder.htm"
 		If Not My.Computer.FileSystem.FileExists(dest) Then
             Throw New InvalidOperationException($"{dest} not found. Please re-install GeodesiX")
         End If
@@ -206,7 +206,7 @@ Partial Friend Class Map
     Public Sub ShowRoute(ByVal origin As String, ByVal destination As String, ByVal mode As String)
 
         MenuVisible = True
-        Dim dest As String = _ApplicationPath.ApplicationPath() & "Directions.htm"
+        Dim dest As String = ApplicationPath_.ApplicationPath() & "Directions.htm"
         If Not My.Computer.FileSystem.FileExists(dest) Then
             Throw New InvalidOperationException($"{dest} not found. Please re-install GeodesiX")
         End If
