@@ -23,7 +23,7 @@ namespace Utilities
 
         #region Interface implementations
 
-        public bool Equals1(HSV other)
+        public bool Equals(HSV other)
         {
             // Each component may differ by less than 0.000001 and still count as equal, so
             // equality is not transitive.
@@ -32,14 +32,9 @@ namespace Utilities
                 && (Math.Abs(Value - other.Value) < .000001);
         }
 
-        bool IEquatable<HSV>.Equals(HSV other)
-        {
-            return Equals1(other);
-        }
-
         public override bool Equals(object obj)
         {
-            return obj is HSV && Equals1((HSV)obj);
+            return obj is HSV && Equals((HSV)obj);
         }
 
         public static bool operator ==(HSV a, HSV b)

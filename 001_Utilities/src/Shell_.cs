@@ -6,10 +6,9 @@ namespace Utilities
     {
         public static int Shell(string command, string arguments = "", ProcessWindowStyle windowstyle = ProcessWindowStyle.Minimized, bool Wait = false, bool UseShellExecute = false, int Timeout = -1)
         {
-            int function_return_value = default;
             // Starts the process without capturing its output; the Process object is disposed
             // before the call returns.
-            var proc = System.Diagnostics.Process.Start(new ProcessStartInfo(command)
+            var proc = Process.Start(new ProcessStartInfo(command)
             {
                 Arguments = arguments,
                 UseShellExecute = UseShellExecute,
@@ -31,7 +30,7 @@ namespace Utilities
             }
             proc?.Dispose();
             // Always returns 0, whether or not the program finished or failed.
-            return function_return_value;
+            return 0;
         }
     }
 }
