@@ -558,7 +558,7 @@ Public Class mainform
       txtGeocoderPlace.Text = "Eiffel Tower"
       WorkOn(txtGeocoderStatus, "Setup")
       Dim query As Geodesics.Query
-      Dim toms As Boolean = False
+      Dim timedOut As Boolean = False
       context = System.Threading.SynchronizationContext.Current
       ' With no current context, a plain SynchronizationContext posts callbacks to the thread
       ' pool, so the handlers would then touch controls off the UI thread.
@@ -603,13 +603,13 @@ Public Class mainform
         Application.DoEvents()
         System.Threading.Thread.Sleep(100)
         If sw.ElapsedMilliseconds > 10000 Then
-          toms = True
+          timedOut = True
           Exit Do
         End If
       Loop Until GeocodeResult <> ""
       Dim elapsed As Long = sw.ElapsedMilliseconds
       sw.Reset()
-      If toms Then Throw New TimeoutException("Geocode timed out after " & elapsed & " mS")
+      If timedOut Then Throw New TimeoutException("Geocode timed out after " & elapsed & " mS")
     Catch ex As Exception
       HandleError(ex)
     End Try
