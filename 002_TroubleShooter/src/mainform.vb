@@ -172,8 +172,7 @@ Public Class mainform
                 End If
                 Dim command As String = "/A ""GeodesiX"""
                 options.SetValue(entry, command)
-                Dim message As String = "  FIXED Excel " & version & " missing addin entry " & command
-                AddWarning(message)
+                AddWarning("  FIXED Excel " & version & " missing addin entry " & command)
                 fixes += 1
               End If
             End If
@@ -355,9 +354,8 @@ Public Class mainform
       Dim gm As New GeodesiX.GoogleMap
       Dim ge As New GeodesiX.GeodesiXEXL
       Dim geo As New Geodesics.Geodesic(context, GeodesiX.MyRegistry.RegistryValue("Key"))
-      Dim currentdomain As System.AppDomain = System.AppDomain.CurrentDomain
       Dim assembly As System.Reflection.Assembly
-      For Each assembly In currentdomain.GetAssemblies
+      For Each assembly In System.AppDomain.CurrentDomain.GetAssemblies
         AddText(assembly.FullName, txtGeodesiXVersion)
       Next
 
@@ -737,8 +735,7 @@ Public Class mainform
       WorkOn(txtDNS)
       For Each adapter As System.Net.NetworkInformation.NetworkInterface In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
         If adapter.OperationalStatus = System.Net.NetworkInformation.OperationalStatus.Up Then
-          Dim dnsaddresses As System.Net.NetworkInformation.IPAddressCollection = adapter.GetIPProperties.DnsAddresses
-          For Each dnsaddress As System.Net.IPAddress In dnsaddresses
+          For Each dnsaddress As System.Net.IPAddress In adapter.GetIPProperties.DnsAddresses
             AddText(dnsaddress.ToString, txtDNS)
           Next
         End If
