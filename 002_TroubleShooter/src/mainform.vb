@@ -235,7 +235,7 @@ Public Class mainform
   Private Sub ClearChildren(parent As System.Windows.Forms.Control)
     For Each ctl As System.Windows.Forms.Control In parent.Controls
       If TypeOf ctl Is RichTextBox Then
-        DirectCast(ctl, RichTextBox).ResetText()
+        ctl.ResetText()
       End If
       If ctl.HasChildren Then
         ClearChildren(ctl)
@@ -887,7 +887,7 @@ Public Class mainform
     InitializeComponent()
 
     ' ADD ANY CUSTOM INITIALIZATION AFTER THE InitializeComponent CALL IN THIS PROCEDURE. 
-    Utilities.CustomLog.StartLogger(CStr(True))
+    Utilities.CustomLog.StartLogger(True)
   End Sub
 
   Private Sub RunToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RunToolStripMenuItem.Click
