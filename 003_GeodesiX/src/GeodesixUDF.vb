@@ -36,8 +36,8 @@ Public Class GeodesixUDF
         ' "version" is answered before the workbook cache is looked up and outside the error
         ' handler.
         If request = "version" Then
-            Dim version = System.Reflection.Assembly.GetExecutingAssembly()
-            Return version.FullName + " at " + version.CodeBase
+            Dim assembly = System.Reflection.Assembly.GetExecutingAssembly()
+            Return assembly.FullName + " at " + assembly.CodeBase
 
         End If
 
@@ -159,9 +159,9 @@ Public Class GeodesixUDF
                     ' The value is in ticks, not milliseconds: 50 gives 500,000 ticks, which is 50
                     ' ms, and that tick count is what the cell shows. Only this instance's timeout
                     ' used by Regex changes.
-                    Dim durms& = CLng(a1) * TimeSpan.TicksPerMillisecond
-                    _RegexTimeout = New TimeSpan(durms)
-                    Return durms
+                    Dim timeoutTicks& = CLng(a1) * TimeSpan.TicksPerMillisecond
+                    _RegexTimeout = New TimeSpan(timeoutTicks)
+                    Return timeoutTicks
 
                 Case "taskpane"
                     Validate_.Validate("visible", a1, "", "true", "false")
@@ -281,13 +281,13 @@ Public Class GeodesixUDF
                     mp.DrawCircle(a1, a2, a3, a4, a5.ToString, a6.ToString, a7, a8, a9.ToString, a10.ToString)
 
                 Case "drawdirections"
-                    Dim latitudes = SplitNumbers_.SplitNumbers(a2.ToString)
+                    Dim points = SplitNumbers_.SplitNumbers(a2.ToString)
                     Validate_.Validate("ID", a1, 0, Int32.MaxValue)
                     ' Numbers are read as latitude, longitude pairs. The label numbers the pairs
                     ' from 1, e.g. i = 4 gives "latitude(3)".
-                    For i = 0 To latitudes.Length - 1 Step 2
-                        Validate_.Validate("latitude(" + (((i / 2) + 1).ToString + ")"), latitudes(i), -180.0, 180.0)
-                        Validate_.Validate("longitude(" + (((i / 2) + 1).ToString + ")"), latitudes(i + 1), -180.0, 180.0)
+                    For i = 0 To points.Length - 1 Step 2
+                        Validate_.Validate("latitude(" + (((i / 2) + 1).ToString + ")"), points(i), -180.0, 180.0)
+                        Validate_.Validate("longitude(" + (((i / 2) + 1).ToString + ")"), points(i + 1), -180.0, 180.0)
                     Next
                     Validate_.Validate("mode", a3, "walking", "driving", "bicycling")
                     Validate_.ValidateColour("strokecolour", a4)
@@ -295,7 +295,7 @@ Public Class GeodesixUDF
                     Validate_.Validate("lineweight", a6, 0, 100)
                     Validate_.Validate("suppressInfowindows", a7, True, False) 'was marker title
                     Validate_.Validate("suppressMarkers", a8, True, False) 'was infowindow
-                    mp.DrawDirections(a1, latitudes, a3.ToString, a4.ToString, a5, a6, a7, a8)
+                    mp.DrawDirections(a1, points, a3.ToString, a4.ToString, a5, a6, a7, a8)
 
                 Case "drawinfowindow"
                     Validate_.Validate("ID", a1, 0, Int32.MaxValue)
@@ -337,30 +337,30 @@ Public Class GeodesixUDF
                     mp.DrawMarker(a1, a2, a3, a4.ToString, a5.ToString)
 
                 Case "drawpolygon"
-                    Dim latitudes = SplitNumbers_.SplitNumbers(a2.ToString)
+                    Dim points = SplitNumbers_.SplitNumbers(a2.ToString)
                     Validate_.Validate("ID", a1, 0, Int32.MaxValue)
-                    For i = 0 To latitudes.Length - 1 Step 2
-                        Validate_.Validate("latitude(" + (((i / 2) + 1).ToString + ")"), latitudes(i), -180.0, 180.0)
-                        Validate_.Validate("longitude(" + (((i / 2) + 1).ToString + ")"), latitudes(i + 1), -180.0, 180.0)
+                    For i = 0 To points.Length - 1 Step 2
+                        Validate_.Validate("latitude(" + (((i / 2) + 1).ToString + ")"), points(i), -180.0, 180.0)
+                        Validate_.Validate("longitude(" + (((i / 2) + 1).ToString + ")"), points(i + 1), -180.0, 180.0)
                     Next
                     Validate_.ValidateColour("strokecolour", a4)
                     Validate_.Validate("strokeopacity", a5, 0.0, 1.0)
                     Validate_.Validate("lineweight", a6, 0, 100)
                     Validate_.ValidateColour("fillcolour", a7)
                     Validate_.Validate("fillopacity", a8, 0.0, 1.0)
-                    mp.DrawPolygon(a1, latitudes, a3.ToString, a4.ToString, a5, a6, a7.ToString, a8)
+                    mp.DrawPolygon(a1, points, a3.ToString, a4.ToString, a5, a6, a7.ToString, a8)
 
                 Case "drawpolyline"
-                    Dim latitudes = SplitNumbers_.SplitNumbers(a2.ToString)
+                    Dim points = SplitNumbers_.SplitNumbers(a2.ToString)
                     Validate_.Validate("ID", a1, 0, Int32.MaxValue)
-                    For i = 0 To latitudes.Length - 1 Step 2
-                        Validate_.Validate("latitude(" + (((i / 2) + 1).ToString + ")"), latitudes(i), -180.0, 180.0)
-                        Validate_.Validate("longitude(" + (((i / 2) + 1).ToString + ")"), latitudes(i + 1), -180.0, 180.0)
+                    For i = 0 To points.Length - 1 Step 2
+                        Validate_.Validate("latitude(" + (((i / 2) + 1).ToString + ")"), points(i), -180.0, 180.0)
+                        Validate_.Validate("longitude(" + (((i / 2) + 1).ToString + ")"), points(i + 1), -180.0, 180.0)
                     Next
                     Validate_.ValidateColour("strokecolour", a4)
                     Validate_.Validate("strokeopacity", a5, 0.0, 1.0)
                     Validate_.Validate("lineweight", a6, 0, 100)
-                    mp.DrawPolyLine(a1, latitudes, a3.ToString, a4.ToString, a5, a6)
+                    mp.DrawPolyLine(a1, points, a3.ToString, a4.ToString, a5, a6)
 
                 Case "help"
                     Validate_.Validate("argument", a1, "", "true", "false")
@@ -474,33 +474,33 @@ Public Class GeodesixUDF
 
     Public Function GreatCircleDistance(latitude1 As Object, longitude1 As Object, latitude2 As Object, longitude2 As Object) As Object
         Try
-            Dim la As Object = ExcelFunctions.GetValue(latitude1)
-            Dim o1 As Object = ExcelFunctions.GetValue(longitude1)
-            Dim la2 As Object = ExcelFunctions.GetValue(latitude2)
-            Dim o2 As Object = ExcelFunctions.GetValue(longitude2)
+            Dim lat1o As Object = ExcelFunctions.GetValue(latitude1)
+            Dim lon1o As Object = ExcelFunctions.GetValue(longitude1)
+            Dim lat2o As Object = ExcelFunctions.GetValue(latitude2)
+            Dim lon2o As Object = ExcelFunctions.GetValue(longitude2)
 
             Dim lat1 As Double, lon1 As Double, lat2 As Double, lon2 As Double
             ' Numeric cells are used as they are. Text is parsed with the current culture, so
             ' "51,5" reads as 51.5 only where the comma is the decimal separator.
-            If TypeOf (la) Is Double Then
-                lat1 = la
-            ElseIf Not Double.TryParse(la.ToString, lat1) Then
-                Return String.Format("Invalid latitude1 '{0}'", la)
+            If TypeOf (lat1o) Is Double Then
+                lat1 = lat1o
+            ElseIf Not Double.TryParse(lat1o.ToString, lat1) Then
+                Return String.Format("Invalid latitude1 '{0}'", lat1o)
             End If
-            If TypeOf (o1) Is Double Then
-                lon1 = o1
-            ElseIf Not Double.TryParse(o1.ToString, lon1) Then
-                Return String.Format("Invalid longitude1, '{0}'", o1)
+            If TypeOf (lon1o) Is Double Then
+                lon1 = lon1o
+            ElseIf Not Double.TryParse(lon1o.ToString, lon1) Then
+                Return String.Format("Invalid longitude1, '{0}'", lon1o)
             End If
-            If TypeOf (la2) Is Double Then
-                lat2 = la2
-            ElseIf Not Double.TryParse(la2.ToString, lat2) Then
-                Return String.Format("Invalid latitude2, '{0}'", la2)
+            If TypeOf (lat2o) Is Double Then
+                lat2 = lat2o
+            ElseIf Not Double.TryParse(lat2o.ToString, lat2) Then
+                Return String.Format("Invalid latitude2, '{0}'", lat2o)
             End If
-            If TypeOf (o2) Is Double Then
-                lon2 = o2
-            ElseIf Not Double.TryParse(o2.ToString, lon2) Then
-                Return String.Format("Invalid longitude2, '{0}'", o2)
+            If TypeOf (lon2o) Is Double Then
+                lon2 = lon2o
+            ElseIf Not Double.TryParse(lon2o.ToString, lon2) Then
+                Return String.Format("Invalid longitude2, '{0}'", lon2o)
             End If
 
             Return Geodesics.GreatCircleDistance_.GreatCircleDistance(lat1, lon1, lat2, lon2)
