@@ -225,8 +225,7 @@ Public Class GeodesixUDF
             End Select
 
             'exclude duplicates (can occur because of format quirks in Excel)
-            Dim time = Date.Now()
-            Dim ticks = time.Ticks
+            Dim ticks = Date.Now.Ticks
             ' A call whose request and all ten arguments match the stored call, arriving within
             ' one second of the previous call, returns the previous result instead of running
             ' again. The divisor is 10,000 ticks per millisecond times 1000. A gap of 4,000,000
@@ -243,7 +242,7 @@ Public Class GeodesixUDF
                     AreEqual_.AreEqual(a8, parg8) AndAlso
                     AreEqual_.AreEqual(a9, parg9) AndAlso
                     AreEqual_.AreEqual(a10, parg10) AndAlso
-                    (ticks - LastCallTicks) / (TimeSpan.TicksPerMillisecond * 1000) < 1 Then
+                    (ticks - LastCallTicks) / TimeSpan.TicksPerSecond < 1 Then
                 LastCallTicks = ticks
                 Return lastresult
             End If
@@ -381,24 +380,18 @@ Public Class GeodesixUDF
                 Case "position"
                     Validate_.Validate("position", a1, "", "bottom", "left", "right", "top")
                     Dim tpm = handler.TaskPanesManager.Items(0)
-                    Dim tppos As ADXExcelTaskPanePosition = handler.TaskPanesManager.Items(0).Position
-                    Dim pos As String = tppos.ToString
                     ' An empty position leaves the pane where it is and only reports its current
                     ' position.
                     Select Case a1.ToString.Trim
                         Case ""
                             'do nothing
                         Case "bottom"
-                            pos = "bottom"
                             tpm.Position = ADXExcelTaskPanePosition.Bottom
                         Case "left"
-                            pos = "left"
                             tpm.Position = ADXExcelTaskPanePosition.Left
                         Case "right"
-                            pos = "right"
                             tpm.Position = ADXExcelTaskPanePosition.Right
                         Case "top"
-                            pos = "top"
                             tpm.Position = ADXExcelTaskPanePosition.Top
                     End Select
                     result = tpm.Position.ToString.ToLower
