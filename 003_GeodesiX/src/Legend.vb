@@ -65,7 +65,7 @@ Public Class Legend
             iBottom += Ticks * LegendHeight * 2
 
             ' Check the width of the numbers
-            Dim T(Ticks) As Double
+            Dim TickValues(Ticks) As Double
             Dim Precision As Integer = Integer.MaxValue
             For i As Integer = 1 To Ticks
                 ' Ticks are spread evenly from MaxHeat down to MinHeat, e.g. 100 and 0 with 5
@@ -77,7 +77,7 @@ Public Class Legend
                     Dim P As Integer = CInt(Math.Floor(Math.Log10(Math.Abs(temp))))
                     If P < Precision Then Precision = P
                 End If
-                T(i) = temp
+                TickValues(i) = temp
             Next
 
             ' Determine label format (count the number which can be accomodated at start as there is no check later)
@@ -90,15 +90,14 @@ Public Class Legend
             End If
 
             ' Define label strings
-            Dim U(Ticks) As String
-            Dim W(Ticks) As Integer
+            Dim Labels(Ticks) As String
+            Dim LabelWidths(Ticks) As Integer
             Dim maxW As Integer = 0
             For i As Integer = 1 To Ticks
-                Dim temp As Double = T(i)
-                U(i) = temp.ToString(LegendFormat)
-                W(i) = CInt(g.MeasureString(U(i), LegendFont).Width)
+                Labels(i) = TickValues(i).ToString(LegendFormat)
+                LabelWidths(i) = CInt(g.MeasureString(Labels(i), LegendFont).Width)
                 ' The widest label sets the right edge that all labels are aligned against.
-                If W(i) > maxW Then maxW = W(i)
+                If LabelWidths(i) > maxW Then maxW = LabelWidths(i)
             Next
 
             ' If the scale and labels are wider than the current width then widen the image
@@ -119,45 +118,43 @@ Public Class Legend
             g.TextRenderingHint = TextRenderingHint.AntiAliasGridFit ' Smooth text
 
             ' Margins etc
-            Dim p2 As Integer
-            Dim p3 As Integer
+            Dim y As Integer
+            Dim ScaleHeight As Integer
 
             ' Clear the target bitmap
             g.Clear(Color.White)
 
             ' Draw the title
-            p2 = Margin
+            y = Margin
             If Title <> "" Then
                 ' The title is centred over the full image width.
-                g.DrawString(Title, TitleFont, Brushes.Black, New Point(CInt((iRight - TitleWidth) / 2), p2))
-                p2 += TextHeight + Margin
+                g.DrawString(Title, TitleFont, Brushes.Black, New Point(CInt((iRight - TitleWidth) / 2), y))
+                y += TextHeight + Margin
             End If
 
             ' Establish parameters for the legend
-            p3 = LegendHeight * 2 * Ticks
+            ScaleHeight = LegendHeight * 2 * Ticks
             ' The scale is one pixel high per row and as tall as the whole label band,
             ' LegendHeight*2*Ticks.
             Dim s As New Size(ScaleWidth, 1)
 
             ' Fill the cells and add the temperature scale
-            For h As Integer = 0 To p3 - 1
+            For h As Integer = 0 To ScaleHeight - 1
                 ' The heat varies from the top down
-                Dim colour As Color = HeatToColour(MaxHeat - h * (MaxHeat - MinHeat) / (p3 - 1), MinHeat, MaxHeat)
+                Dim colour As Color = HeatToColour(MaxHeat - h * (MaxHeat - MinHeat) / (ScaleHeight - 1), MinHeat, MaxHeat)
                 ' The top row gets MaxHeat and the bottom row gets MinHeat.
                 Using brush As New SolidBrush(colour)
-                    g.FillRectangle(brush, New Rectangle(New Point(Margin, p2 + h), s))
+                    g.FillRectangle(brush, New Rectangle(New Point(Margin, y + h), s))
                 End Using
             Next h
-
-            Dim tt = New GraphicsPath
 
             ' For each tick 
             For i As Integer = 1 To Ticks
                 ' Add the temperature scale label
-                g.DrawString(U(i), LegendFont, Brushes.Black, New Point(Margin + ScaleWidth + InnerMargin + maxW - W(i), p2))
+                g.DrawString(Labels(i), LegendFont, Brushes.Black, New Point(Margin + ScaleWidth + InnerMargin + maxW - LabelWidths(i), y))
                 ' For example, LegendHeight 14 with 5 ticks gives a step of 28 + 3.5, which CInt
                 ' rounds to 32.
-                p2 = CInt(p2 + LegendHeight * 2 + LegendHeight / (Ticks - 1))
+                y = CInt(y + LegendHeight * 2 + LegendHeight / (Ticks - 1))
             Next
 
             ' draw border in three colours
