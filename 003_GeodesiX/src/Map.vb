@@ -426,17 +426,17 @@ Partial Friend Class Map
 		' From https://stackoverflow.com/questions/32885164/add-and-expand-tooltips-for-combobox-items-when-dropped-down
 
 		Dim objWorkbook As Object = Nothing
-		Dim listFilenames As New List(Of String)
+		Dim sheetNames As New List(Of String)
 		Dim maxWidth As Integer = 0
 		Dim thisWidth As Integer
 
 		Try
 			Dim objExcel = Me.GeodesiXEXL.Excel
-			listFilenames.Clear()
+			sheetNames.Clear()
 
 			' The blank entry lets the user pick "nothing", and SheetChanged turns that into the
 			' default geocoder.
-			listFilenames.Add("") ' A blank entry to clear the selected item from the combobox
+			sheetNames.Add("") ' A blank entry to clear the selected item from the combobox
 
 			' With no active workbook the list keeps its previous items. The Finally block still
 			' runs, but objWorkbook is Nothing at that point.
@@ -447,7 +447,7 @@ Partial Friend Class Map
 			For i As Integer = 1 To objWorkbook.Worksheets.Count
 				objWorksheet = objWorkbook.Worksheets(i)
 				' -1 is Excel's xlSheetVisible, so hidden and very hidden sheets are never listed.
-				If objWorksheet.Visible = -1 Then listFilenames.Add(objWorksheet.Name.ToString)
+				If objWorksheet.Visible = -1 Then sheetNames.Add(objWorksheet.Name.ToString)
 				' Each worksheet's COM reference is released inside the loop so Excel is not held
 				' open by leftover references.
 				Runtime.InteropServices.Marshal.ReleaseComObject(objWorksheet)
@@ -455,7 +455,7 @@ Partial Friend Class Map
 
 			cmbSheets.Items.Clear()
 			Using g As Graphics = Me.CreateGraphics()
-				For Each s In listFilenames.OrderBy(Function(q) q)
+				For Each s In sheetNames.OrderBy(Function(q) q)
 					thisWidth = CInt(g.MeasureString(s, cmbSheets.Font).Width)
 					If (thisWidth > maxWidth) Then
 						maxWidth = thisWidth
@@ -635,10 +635,6 @@ Partial Friend Class Map
     End Sub
 
     Private Sub QuadrantChosen(chosen As String)
-
-        Dim TaskPane = GeodesiXEXL.TaskPanesManager.Items(0)
-        Dim position = GeodesiXEXL.TaskPanesManager.Items(0).Position
-        Dim positionString = position.ToString()
 
         ' An unknown choice leaves the position unchanged, but the selector is still closed.
         Select Case chosen
