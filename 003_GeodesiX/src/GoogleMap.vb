@@ -302,7 +302,7 @@ Public Class GoogleMap
         _MapFile = filename
         Dim _url = "file://" & filename
         AddURLParm(_url, "api", My.Settings.GoogleMapsURI)     ' "https://maps.googleapis.com/maps/api/js")
-        AddURlParm(_url, "version", My.Settings.GoogleMapsVersion)
+        AddURLParm(_url, "version", My.Settings.GoogleMapsVersion)
         AddURLParm(_url, "language", Me.Language2)
         AddURLParm(_url, "region", _Regionbias)
         AddURLParm(_url, "mapstyle", My.Settings.MapStyle)
