@@ -16,7 +16,7 @@ Namespace My
     End Class
 
     ''' <summary>
-    ''' My.Settings: the settings in My/Resources/Models.Designer.vb.
+    ''' My.Settings: the settings in My/Settings.Designer.vb.
     ''' </summary>
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
     Friend Module MySettingsProperty
