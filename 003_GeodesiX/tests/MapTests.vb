@@ -214,6 +214,18 @@ Public Class MapTests
     End Sub
 
     <Fact>
+    Public Sub ShowRouteAndShowFlightOpenTheirPages()
+        Host.OnUI(Sub()
+            Pane.ShowRoute("Paris", "London", "driving")
+            Assert.Contains("/Directions.htm?origin=Paris&destination=London&mode=driving&", Source())
+            Assert.Equal("route", Pane.Showing)
+            Pane.ShowFlight(48.85, 2.35, 51.5, -0.12)
+            Assert.Contains("/FlightPath.htm?lat1=48.85&lon1=2.35&lat2=51.5&lon2=-0.12&", Source())
+            Assert.Equal("flight", Pane.Showing)
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DrawKmlAndLegend()
         Dim kml = Path.Combine(Path.GetTempPath(), "maptests.kml")
         File.WriteAllText(kml, "<kml><Placemark><coordinates>1,2 3,4 5,6</coordinates></Placemark><Placemark><Polygon><coordinates>7,8,0 9,10,0</coordinates></Polygon></Placemark></kml>")
